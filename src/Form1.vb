@@ -55,6 +55,7 @@ Public Class Form1
         End If
         ' A missing option file is first written from the designer defaults, so the read below
         ' finds one.
+        cs = CBAnim.CheckState
         If Not My.Computer.FileSystem.FileExists(MBS.OptionFile) Then WriteOptionFile()
         ReadOptionFile()
         ' This is taken after ReadOptionFile so the saved animation setting is used.
@@ -214,15 +215,15 @@ Public Class Form1
             ' True is compared as the text "True", which is what Boolean.ToString writes, and the
             ' match is case-sensitive. Item(0) is Wert, the only attribute written. A missing node
             ' throws into the Catch, and settings read before it stay applied.
-            CBConnect.Checked = String.Equals(True, nd.Attributes.Item(0).Value)
+            CBConnect.Checked = String.Equals("True", nd.Attributes.Item(0).Value)
             MBS.AutoConnect = CBConnect.Checked
 
             nd = xDoc.SelectSingleNode(nodePath & "/ImmerVorgergrund")
-            CBTop.Checked = String.Equals(True, nd.Attributes.Item(0).Value)
+            CBTop.Checked = String.Equals("True", nd.Attributes.Item(0).Value)
             Me.TopMost = CBTop.Checked
 
             nd = xDoc.SelectSingleNode(nodePath & "/FensterpositionMerken")
-            CBPos.Checked = String.Equals(True, nd.Attributes.Item(0).Value)
+            CBPos.Checked = String.Equals("True", nd.Attributes.Item(0).Value)
             If CBPos.Checked = True Then
                 CPoint = New Drawing.Point
                 nd = xDoc.SelectSingleNode(nodePath & "/FensterpositionMerken/PosX")
@@ -233,7 +234,7 @@ Public Class Form1
             End If
 
             nd = xDoc.SelectSingleNode(nodePath & "/MinimiertStarten")
-            CBMin.Checked = String.Equals(True, nd.Attributes.Item(0).Value)
+            CBMin.Checked = String.Equals("True", nd.Attributes.Item(0).Value)
             If CBMin.Checked = False Then
                 Me.WindowState = FormWindowState.Normal
             Else
@@ -318,8 +319,8 @@ Public Class Form1
         Label1.Text = StartGleis
         ' This texture is read only from the start track, and BTextur later writes it to every
         ' listed track.
-        TexturAlt = Functions.get_Rail_Get_Set_Texture(StartGleis)
-        Functions.set_Rail_Get_Set_Texture(StartGleis, TexturRichtung)
+        TexturAlt = Functions.Rail_Get_Set_Texture(StartGleis)
+        Functions.Rail_Get_Set_Texture(StartGleis) = TexturRichtung
         Functions.Rail_GetBeginEnd(StartGleis, 0)
         AnfangAlt = TrackCoordinates(0)
         EndeAlt = TrackCoordinates(1)
@@ -477,7 +478,7 @@ Public Class Form1
         Else
             PA0.PingPoint = AnfangNeu
         End If
-        Functions.set_Rail_Get_Set_Texture(StartGleis, TexturRot)
+        Functions.Rail_Get_Set_Texture(StartGleis) = TexturRot
         Functions.Object_SelectOne(False, StartGleis)
 
         ' A track that is already listed stops automatic mode either way. On Yes the search can go
@@ -596,7 +597,7 @@ Public Class Form1
 
             Dim GS As String
             For Each GS In Gesetzt
-                Functions.set_Rail_Get_Set_Texture(GS, TexturAlt)
+                Functions.Rail_Get_Set_Texture(GS) = TexturAlt
             Next
         End If
     End Sub
