@@ -33,7 +33,7 @@ Public Class Server
             Dim Client As TcpClient
             Try
                 Client = Listener.AcceptTcpClient()
-            Catch ex As SocketException ' Beenden
+            Catch ex As Exception ' Beenden
                 Exit Sub
             End Try
             Try
