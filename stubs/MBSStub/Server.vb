@@ -5,7 +5,7 @@ Imports System.Net.Sockets
 
 ''' <summary>
 ''' Answers each line of a connection with one line, on a background thread, and prints each
-''' command with its answer. Anlage may be replaced while it runs.
+''' command with its answer.
 ''' </summary>
 Public Class Server
     Public Anlage As Anlage
