@@ -179,10 +179,12 @@ Public Class Form1
         xmlElemSub.SetAttribute("Wert", (CBTop.Checked.ToString))
         xmlElemSub = AppendElement(xmlElem, "FensterpositionMerken")
         xmlElemSub.SetAttribute("Wert", (CBPos.Checked.ToString))
+        ' A minimized or maximized window keeps its normal position in RestoreBounds.
+        Dim Pos As Drawing.Point = If(Me.WindowState = FormWindowState.Normal, Me.Location, Me.RestoreBounds.Location)
         xmlElemSub1 = AppendElement(xmlElemSub, "PosX")
-        xmlElemSub1.SetAttribute("Wert", Me.Location.X.ToString)
+        xmlElemSub1.SetAttribute("Wert", Pos.X.ToString)
         xmlElemSub1 = AppendElement(xmlElemSub, "PosY")
-        xmlElemSub1.SetAttribute("Wert", Me.Location.Y.ToString)
+        xmlElemSub1.SetAttribute("Wert", Pos.Y.ToString)
         xmlElemSub = AppendElement(xmlElem, "MinimiertStarten")
         xmlElemSub.SetAttribute("Wert", (CBMin.Checked.ToString))
         xmlElemSub = AppendElement(xmlElem, "MBSAnimation")
@@ -321,6 +323,8 @@ Public Class Form1
         ' listed track.
         TexturAlt = Functions.Rail_Get_Set_Texture(StartGleis)
         Functions.Rail_Get_Set_Texture(StartGleis) = TexturRichtung
+        ' Listed as soon as its texture is changed, so BTextur restores it on every later exit.
+        Gesetzt.Add(StartGleis)
         Functions.Rail_GetBeginEnd(StartGleis, 0)
         AnfangAlt = TrackCoordinates(0)
         EndeAlt = TrackCoordinates(1)
@@ -394,9 +398,6 @@ Public Class Form1
         Label2.Text = WeiterGleis
         BWeiter.Enabled = True
         BStop.Enabled = True
-        ' The start track is listed only once a next track has been found. Every earlier exit
-        ' leaves Gesetzt empty, so BTextur then restores nothing.
-        Gesetzt.Add(StartGleis)
 
     End Sub
 
@@ -406,6 +407,8 @@ Public Class Form1
         Label2.Text = "=========="
         Label3.Text = ""
         BWeiter.Enabled = False
+        ' True in the retry of a crossing on its second track.
+        Dim ZweitesGleis As Boolean = (index = 1)
         Functions.Rail_GetBeginEnd(StartGleis, index)
         ' Index only carries the 1 set for a crossing into this one call. It is reset so every
         ' later track is read with 0.
@@ -441,8 +444,8 @@ Public Class Form1
         ElseIf Ueberein = 2 Then
             ' Type 7 is retried once with index 1. BWeiter is enabled first because PerformClick
             ' only raises Click on an enabled button. The nested call reads the same WeiterGleis
-            ' and resets index after using it.
-            If Functions.Rail_GetTyp(StartGleis) = 7 Then
+            ' and resets index after using it; if neither track joins, it stops as below.
+            If Functions.Rail_GetTyp(StartGleis) = 7 And Not ZweitesGleis Then
                 index = 1
                 BWeiter.Enabled = True
                 Label3.Text = "Stop an Kreuzung"
