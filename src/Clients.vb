@@ -79,32 +79,35 @@ Module Clients
             End If
         Catch ex As Exception
             CE_Error = ex
+            C_Client.Close()
             Connect = False
             Exit Function
         End Try
 
+        ' Cleared before the event thread starts, because its loop runs only while it is False.
+        Clients_End = False
         If AlsoEvents Then
             EventThread = New System.Threading.Thread(AddressOf GetEvent)
             ' Background, so a blocked ReadLine does not keep the process alive on exit.
             EventThread.IsBackground = True
             EventThread.Start()
         End If
-        Clients_End = False
         Connect = True
     End Function
 
     Public Function Disconnect() As Boolean
         ' Set first so the send functions stop writing to the closing streams.
         Clients_End = True
-        C_Client.Close()
-        C_Stream.Close()
-        C_Write.Close()
-        C_Read.Close()
+        ' Without a Connect, or after a failed one, some of these are still Nothing.
+        C_Client?.Close()
+        C_Stream?.Close()
+        C_Write?.Close()
+        C_Read?.Close()
         If AlsoEvents Then
-            E_Client.Close()
-            E_Stream.Close()
-            E_Read.Close()
-            If EventThread.IsAlive Then
+            E_Client?.Close()
+            E_Stream?.Close()
+            E_Read?.Close()
+            If EventThread?.IsAlive Then
                 Try
                     EventThread.Abort()
                 Catch ex As Exception
@@ -131,8 +134,8 @@ Module Clients
             Loop
         Catch ex As Exception
             ' Any read or handler exception ends the thread, and no events are delivered until the
-            ' next Connect.
-            MessageBox.Show(ex.Message, "Verbindungsfehler Event")
+            ' next Connect. Disconnect ends the read this way too, and that is no error to show.
+            If Not Clients_End Then MessageBox.Show(ex.Message, "Verbindungsfehler Event")
         End Try
 
     End Sub
@@ -151,7 +154,7 @@ Module Clients
         ' Group answers are read only at "11", so a direct read here while a group is open would
         ' consume a group answer.
         If Command = "10" Or Command = "11" Or Group = True Or
-            Command = "Beginn" Or Command = "End" Then
+            Command = "Begin" Or Command = "End" Then
             ResultCode = "0"
             C_Parameter = New List(Of String)(New String() {"Gruppenkommandos verwenden!"})
             Dim T1 As String = "Bei der Verwendung von Kommandogruppen" & vbCrLf & vbCrLf
@@ -161,9 +164,9 @@ Module Clients
             Exit Function
         End If
 
-        C_Write.WriteLine(Command)  ' Befehl senden
-        C_Write.Flush()
         Try
+            C_Write.WriteLine(Command)  ' Befehl senden
+            C_Write.Flush()
             Answer = C_Read.ReadLine() ' lesen der Antwort
             ' The answer format is code;field;field. Example: "1;5;abc" gives C_Parameter
             ' {"5","abc"}, ResultLength 3 and True. With only a code, the code stays in the list.
@@ -173,6 +176,7 @@ Module Clients
             If ResultLength > 1 Then
                 C_Parameter.RemoveAt(0) '1. ResultCode entfernen
             End If
+            ResultCode = Code
             Send_Command = (Code = "1")
         Catch ex As Exception ' Verbindungsabbruch o.a.
             CE_Error = ex
@@ -208,8 +212,15 @@ Module Clients
                     Exit Function
                 End If
                 ' Nothing is read here; only "11" reads answers from the stream.
-                C_Write.WriteLine("10")  ' Befehl senden
-                C_Write.Flush()
+                Try
+                    C_Write.WriteLine("10")  ' Befehl senden
+                    C_Write.Flush()
+                Catch ex As Exception ' Verbindungsabbruch o.a.
+                    CE_Error = ex
+                    ResultCode = "0"
+                    Send_CommandGroup = (ResultCode = "1")
+                    Exit Function
+                End Try
                 If Not (Group) Then
                     Group = Not Group
                 End If
@@ -234,45 +245,53 @@ Module Clients
                     Send_CommandGroup = (ResultCode = "1")
                     Exit Function
                 End If
-                C_Write.WriteLine("11")  ' Befehl senden
-                C_Write.Flush()
-                ' Group is cleared before reading, so a failed read below does not leave the group
-                ' open.
-                If (Group) Then
-                    Group = Not Group
-                End If
+                Try
+                    C_Write.WriteLine("11")  ' Befehl senden
+                    C_Write.Flush()
+                    ' Group is cleared before reading, so a failed read below does not leave the
+                    ' group open.
+                    If (Group) Then
+                        Group = Not Group
+                    End If
 
-                Answer = C_Read.ReadLine() ' lesen der Antwort= Anz Ergebnisse
-                ' GAnswer is a structure, so Add stores a copy, and the new list for each line
-                ' keeps the entries from sharing one list.
-                CGOne.C_Parameter = New List(Of String)(Answer.Split(";"))
-                CGOne.ResultLength = CGOne.C_Parameter.Count
-                If CGOne.C_Parameter(0).StartsWith("1") Then
-                    ResultCode = "1"
-                Else
-                    ResultCode = "0"
-                End If
-                If CGOne.C_Parameter.Count > 1 Then
-                    CGOne.C_Parameter.RemoveAt(0) '1. ResultCode entfernen
-                End If
-                ' The first field after the code is the count of further lines. Example: "1;3"
-                ' reads 4 more lines, CGAall ends with 5 entries and ResultCode has 5 digits.
-                Answers = CGOne.C_Parameter(0)
-                CGAall.Add(CGOne)
-                For i = 1 To Answers + 1
-                    Answer = C_Read.ReadLine() ' lesen der Antwort Ergebnisse
+                    Answer = C_Read.ReadLine() ' lesen der Antwort= Anz Ergebnisse
+                    ' GAnswer is a structure, so Add stores a copy, and the new list for each line
+                    ' keeps the entries from sharing one list.
                     CGOne.C_Parameter = New List(Of String)(Answer.Split(";"))
                     CGOne.ResultLength = CGOne.C_Parameter.Count
                     If CGOne.C_Parameter(0).StartsWith("1") Then
-                        ResultCode = ResultCode & "1"
+                        ResultCode = "1"
                     Else
-                        ResultCode = ResultCode & "0"
+                        ResultCode = "0"
                     End If
                     If CGOne.C_Parameter.Count > 1 Then
                         CGOne.C_Parameter.RemoveAt(0) '1. ResultCode entfernen
                     End If
+                    ' The first field after the code is the count of further lines. Example:
+                    ' "1;3" reads 4 more lines, CGAall ends with 5 entries and ResultCode has 5
+                    ' digits.
+                    Answers = CGOne.C_Parameter(0)
                     CGAall.Add(CGOne)
-                Next
+                    For i = 1 To Answers + 1
+                        Answer = C_Read.ReadLine() ' lesen der Antwort Ergebnisse
+                        CGOne.C_Parameter = New List(Of String)(Answer.Split(";"))
+                        CGOne.ResultLength = CGOne.C_Parameter.Count
+                        If CGOne.C_Parameter(0).StartsWith("1") Then
+                            ResultCode = ResultCode & "1"
+                        Else
+                            ResultCode = ResultCode & "0"
+                        End If
+                        If CGOne.C_Parameter.Count > 1 Then
+                            CGOne.C_Parameter.RemoveAt(0) '1. ResultCode entfernen
+                        End If
+                        CGAall.Add(CGOne)
+                    Next
+                Catch ex As Exception ' Verbindungsabbruch o.a.
+                    CE_Error = ex
+                    ResultCode = "0"
+                    Send_CommandGroup = (ResultCode = "1")
+                    Exit Function
+                End Try
                 ' One failing line fails the whole group. Details stay in CGAall, and C_Parameter
                 ' remains empty on success.
                 If ResultCode.Contains("0") Then
@@ -297,8 +316,15 @@ Module Clients
                     Send_CommandGroup = (ResultCode = "1")
                     Exit Function
                 End If
-                C_Write.WriteLine(Command)  ' Befehl senden
-                C_Write.Flush()
+                Try
+                    C_Write.WriteLine(Command)  ' Befehl senden
+                    C_Write.Flush()
+                Catch ex As Exception ' Verbindungsabbruch o.a.
+                    CE_Error = ex
+                    ResultCode = "0"
+                    Send_CommandGroup = (ResultCode = "1")
+                    Exit Function
+                End Try
                 ResultCode = "1"
                 Send_CommandGroup = (ResultCode = "1")
         End Select

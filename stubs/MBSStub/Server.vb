@@ -10,6 +10,7 @@ Imports System.Net.Sockets
 Public Class Server
     Public Anlage As Anlage
     Private Listener As TcpListener
+    Private Verbindung As TcpClient
 
     Public Sub New(ByVal Anlage As Anlage, Optional ByVal Port As Integer = 31285)
         Me.Anlage = Anlage
@@ -23,8 +24,12 @@ Public Class Server
         t.Start()
     End Sub
 
+    ''' <summary>
+    ''' Stops serving and drops the open connection, as the simulation does when it quits.
+    ''' </summary>
     Public Sub Beenden()
         Listener.Stop()
+        Verbindung?.Close()
     End Sub
 
     Private Sub Bedienen()
@@ -33,6 +38,7 @@ Public Class Server
             Dim Client As TcpClient
             Try
                 Client = Listener.AcceptTcpClient()
+                Verbindung = Client
             Catch ex As Exception ' Beenden
                 Exit Sub
             End Try
