@@ -457,7 +457,7 @@ Module Functions
         If CountdownList.Count <= 0 Then Exit Sub
         CountdownValue.Clear()
         For Each s In CountdownList
-            result = Send_Command("71;s")
+            result = Send_Command(String.Join(";", {"71", s}))
             If result Then
                 d = " Rest=" + C_Parameter(0) + "s von " + C_Parameter(1) + "s"
                 If C_Parameter(2) = "1" Then
@@ -669,7 +669,6 @@ Module Functions
         ' Single.ToString formats with the current culture, so the decimal separator follows the
         ' machine settings.
         c = String.Join(";", {c, Ping.PingPoint.x.ToString, Ping.PingPoint.y.ToString, Ping.PingPoint.z.ToString, Ping.inX.ToString, Ping.inY.ToString, Ping.inZ.ToString, Ping.SendTo})
-        If Not Ping.SendTo = "" Then c = String.Join(";", {c, Ping.SendTo})
         If Group Then
             Send_CommandGroup(c)
             Return True
@@ -962,7 +961,11 @@ Module Functions
         '260 Befehlsparameter 0 - Kameraname (ohne Angabe, dann aktive); 1 - breite in Pixel; 2 - höhe in Pixel; 3 - comprimieren (0-100) (hier wird als Bild an MBS zurück gegeben
         result = Send_Command(String.Join(";", {"260", camera, width, hight, compress}))
         ' The file is always written as JPEG, whatever extension Name has.
-        If result Then Base64ToImage(C_Parameter(0)).Save(Name, System.Drawing.Imaging.ImageFormat.Jpeg)
+        If result Then
+            Using img As Image = Base64ToImage(C_Parameter(0))
+                img.Save(Name, System.Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
+        End If
     End Sub
     ''' <summary>
     ''' Decodes base64 text into an Image. Convert.FromBase64String throws on text that is not valid
@@ -1713,7 +1716,6 @@ Module Functions
         ' The offset was added only to make the comparison, so it is taken off StartAngel again
         ' before the structure is returned.
         FollowOrentation.StartAngel.z = FollowOrentation.StartAngel.z - OffsetAngel
-        FollowOrentation.EndAngel.z = FollowOrentation.EndAngel.z - OffsetAngel
         Return FollowOrentation
     End Function
     Public Function Object_RotateTo(ByVal follower As String, ByRef x1_0Grad As Boolean, ByVal followme As String) As FollowAngel
