@@ -10,6 +10,7 @@ Public Class StreckeTests
     Const Frage As String = "Richtung festlegen: Weiter in Pfeilrichtung?"
     Const Ende As String = "Streckenende: Kein weiteres Gleis"
     Const Leer As String = "=========="
+    Const Halt As String = "Stop an Weiche: Weiche ist nicht freigeschalten" & vbCrLf & vbCrLf & "Manuell freischalten?"
 
     ''' <summary>
     ''' Selects the start in the stand-in, presses Start Gleis and answers the direction question.
@@ -36,6 +37,45 @@ Public Class StreckeTests
             Assert.Equal(Ein, Stub.Anlage.Animation)
             Assert.True(f.MSIDisconnect.Enabled)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub AbgebrocheneVerbindungWirdGemeldetStattZuAbsturz()
+        Dim f As Form1 = Oeffnen()
+        Stub.Beenden()
+        ' The first command reads the end of the connection, the second one cannot be written.
+        For i As Integer = 1 To 2
+            Assert.Equal({"Falsche Auswahl: Kein Objekte ausgewählt"}, Klick(f.BStartGleis, "OK"))
+        Next
+        Assert.IsType(Of IO.IOException)(Clients.CE_Error)
+    End Sub
+
+    <Fact>
+    Public Sub EreignisseKommenAnUndTrennenZeigtKeinenFehler()
+        Dim f As Form1 = Oeffnen()
+        f.MSIDisconnect.PerformClick()
+        Dim Ereignisse As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 31286)
+        Dim Gelesen As New Concurrent.ConcurrentQueue(Of String)
+        Ereignisse.Start()
+        Clients.AlsoEvents = True
+        Clients.EventDelegat = AddressOf Gelesen.Enqueue
+        Try
+            f.MSIConnect.PerformClick()
+            Using Verbindung As Net.Sockets.TcpClient = Ereignisse.AcceptTcpClient(), Schreiber As New IO.StreamWriter(Verbindung.GetStream())
+                Schreiber.WriteLine("1;Weiche")
+                Schreiber.Flush()
+                Warten(Function() Gelesen.Count > 0)
+                Assert.Equal({"1;Weiche"}, Gelesen)
+                ' Disconnect ends the waiting read, and no box opens in the second after it.
+                Assert.Empty(Boxen(Sub()
+                                       f.MSIDisconnect.PerformClick()
+                                       Warten(Function() False, 1)
+                                   End Sub))
+            End Using
+        Finally
+            Clients.AlsoEvents = False
+            Ereignisse.Stop()
+        End Try
     End Sub
 
     <Fact>
@@ -77,7 +117,6 @@ Public Class StreckeTests
 
     <Fact>
     Public Sub WeicheHaeltBisSieUmgestelltIst()
-        Const Halt As String = "Stop an Weiche: Weiche ist nicht freigeschalten" & vbCrLf & vbCrLf & "Manuell freischalten?"
         Dim f As Form1 = Oeffnen()
         Starten(f, "G3", "Yes")
         Assert.Equal({Halt}, Klick(f.BWeiter, "No"))
@@ -96,6 +135,11 @@ Public Class StreckeTests
         Starten(f, "Bogen", "Yes")
         Assert.Empty(Klick(f.BWeiter))
         Assert.Equal({"Kreuzung", "G3", ""}, {f.Label1.Text, f.Label2.Text, f.Label3.Text})
+        ' K2, which neither of its tracks joins to G5, is tried once on each and then stops.
+        Starten(f, "G5", "Yes")
+        Assert.Equal({Halt}, Klick(f.BWeiter, "No"))
+        Assert.Equal("K2", f.Label1.Text)
+        Assert.False(f.BWeiter.Enabled)
     End Sub
 
     <Fact>
