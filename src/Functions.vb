@@ -1681,7 +1681,6 @@ Module Functions
         firstResult = result
         FollowOrentation.EndAngel = Object_Angel_Get_Set(followme)
         result = firstResult And result
-        result = firstResult And result
         ' Leaving through Exit Function returns a FollowAngel with all fields zero, not the last
         ' FollowOrentation. Callers must check result first.
         If Not result Then Exit Function
