@@ -977,8 +977,7 @@ Module Functions
         strm = New MemoryStream(bytes, 0, bytes.Length)
         ' The stream is not closed here. GDI+ needs the source stream open for as long as the
         ' image is used.
-        Dim img As Image = Image.FromStream(strm, True)
-        Return img
+        Return Image.FromStream(strm, True)
     End Function
     Public Property Camera_Active_Get_Set(Optional ByVal Set_technicview As Boolean = False) As String
         'Nr.: 270 Befehlsparameter 0 - CameraName; 1 - 0-unText / 1-andereText (Ist nur für 2D-Kamera)     Set: 271 Befehlsparameter 0 - neue aktive Kamera; 1 - (ohne Angabe kein Wechsel der textuelle Ansicht unverändert)
@@ -1078,13 +1077,13 @@ Module Functions
         TrackParameter.l2 = 0
         TrackParameter.c_angel = 0
         If Group Then
-            Send_CommandGroup(String.Join(";", {"303", name, CType(index, Object), "0"}))
+            Send_CommandGroup(String.Join(";", {"303", name, index, "0"}))
             Return -1
         End If
         ' This costs an extra round trip. An unknown rail returns -1 before command 303 is sent.
         typ = Rail_GetTyp(name)
         If typ = -1 Then Return -1 'nicht vorhanden
-        result = Send_Command(String.Join(";", {"303", name, CType(index, Object), "0"}))
+        result = Send_Command(String.Join(";", {"303", name, index, "0"}))
         If Not result Then Return -1
         ' Reply order is lg, start, l1, r, angel, l2, c_angel, at parameters 0 to 6.
         TrackParameter.lg = CSng(C_Parameter(0))
@@ -1101,7 +1100,7 @@ Module Functions
         Dim co As Coordinates
         TrackCoordinates.Clear()
         If Group Then
-            Send_CommandGroup(String.Join(";", {"303", name, CType(index, Object), "1"}))
+            Send_CommandGroup(String.Join(";", {"303", name, index, "1"}))
             Return -1
         End If
         typ = Rail_GetTyp(name)
@@ -1116,7 +1115,7 @@ Module Functions
         Else
             index = 0
         End If
-        result = Send_Command(String.Join(";", {"303", name, CType(index, Object), "1"}))
+        result = Send_Command(String.Join(";", {"303", name, index, "1"}))
         If Not result Then Return -1
         ' Reply parameters 0 to 6 are the seven track values read by Rail_GetParameter. The
         ' coordinate triples start at parameter 7. Example: 13 parameters give two points, at 7
@@ -1134,7 +1133,7 @@ Module Functions
         Dim co As Coordinates
         TrackCoordinates.Clear()
         If Group Then
-            Send_CommandGroup(String.Join(";", {"303", name, CType(index, Object), "1"}))
+            Send_CommandGroup(String.Join(";", {"303", name, index, "1"}))
             Return -1
         End If
         typ = Rail_GetTyp(name)
@@ -1146,7 +1145,7 @@ Module Functions
         Else
             index = 0
         End If
-        result = Send_Command(String.Join(";", {"303", name, CType(index, Object), "1"}))
+        result = Send_Command(String.Join(";", {"303", name, index, "1"}))
         If Not result Then Return -1
         ' Only the first and the last triple are kept, so TrackCoordinates then holds exactly two
         ' entries. With a single triple, both entries are the same point.
