@@ -221,9 +221,7 @@ Module Clients
                     Send_CommandGroup = (ResultCode = "1")
                     Exit Function
                 End Try
-                If Not (Group) Then
-                    Group = Not Group
-                End If
+                Group = True
                 ResultCode = "1"
                 Send_CommandGroup = (ResultCode = "1")
             Case Is = "11", "End"
@@ -250,9 +248,7 @@ Module Clients
                     C_Write.Flush()
                     ' Group is cleared before reading, so a failed read below does not leave the
                     ' group open.
-                    If (Group) Then
-                        Group = Not Group
-                    End If
+                    Group = False
 
                     Answer = C_Read.ReadLine() ' lesen der Antwort= Anz Ergebnisse
                     ' GAnswer is a structure, so Add stores a copy, and the new list for each line
