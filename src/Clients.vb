@@ -212,15 +212,10 @@ Module Clients
                     Exit Function
                 End If
                 ' Nothing is read here; only "11" reads answers from the stream.
-                Try
-                    C_Write.WriteLine("10")  ' Befehl senden
-                    C_Write.Flush()
-                Catch ex As Exception ' Verbindungsabbruch o.a.
-                    CE_Error = ex
-                    ResultCode = "0"
+                If Not WriteGroupLine("10") Then
                     Send_CommandGroup = (ResultCode = "1")
                     Exit Function
-                End Try
+                End If
                 Group = True
                 ResultCode = "1"
                 Send_CommandGroup = (ResultCode = "1")
@@ -312,18 +307,28 @@ Module Clients
                     Send_CommandGroup = (ResultCode = "1")
                     Exit Function
                 End If
-                Try
-                    C_Write.WriteLine(Command)  ' Befehl senden
-                    C_Write.Flush()
-                Catch ex As Exception ' Verbindungsabbruch o.a.
-                    CE_Error = ex
-                    ResultCode = "0"
+                If Not WriteGroupLine(Command) Then
                     Send_CommandGroup = (ResultCode = "1")
                     Exit Function
-                End Try
+                End If
                 ResultCode = "1"
                 Send_CommandGroup = (ResultCode = "1")
         End Select
+    End Function
+    ''' <summary>
+    ''' Writes one line of a group without reading. A dropped connection is kept in CE_Error, sets
+    ''' ResultCode to "0" and gives False.
+    ''' </summary>
+    Private Function WriteGroupLine(ByVal Command As String) As Boolean
+        Try
+            C_Write.WriteLine(Command)  ' Befehl senden
+            C_Write.Flush()
+        Catch ex As Exception ' Verbindungsabbruch o.a.
+            CE_Error = ex
+            ResultCode = "0"
+            Return False
+        End Try
+        Return True
     End Function
     Public DataFile As String
     ''' <summary>
